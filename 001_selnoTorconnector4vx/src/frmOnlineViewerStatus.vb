@@ -1,0 +1,2 @@
+Public Class frmOnlineViewerStatus
+End Class
