@@ -881,7 +881,7 @@ Public Class frmMain
         Select Case uwiType
             Case UWI_Type.HTML
                 sDataToSend = GetHeader(uwiType) & sDataToSendHTML
-            Case UWI_Type.JS
+            Case UWI_Type.JS, UWI_Type.USVERSION, UWI_Type.USVERSIONJS
                 sDataToSend = GetHeader(uwiType)
             Case UWI_Type.PROCESS, UWI_Type.PROCESSJS
                 sDataToSend = GetHeader(uwiType, uwiAnswer, sFileNotExists, sTheId)
@@ -965,7 +965,7 @@ Public Class frmMain
                 End If
 
             Case UWI_Type.USVERSION, UWI_Type.USVERSIONJS
-                sHeaderToSend &= "HTTP/1.0 200 OK"
+                sHeaderToSend &= "HTTP/1.0 200 OK" & vbNewLine & vbNewLine
 
         End Select
 
