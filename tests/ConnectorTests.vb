@@ -8,7 +8,8 @@ Public Class ConnectorTests
     'C1, C2: start without a port argument, the page, the version and the 404s
     <Fact>
     Public Sub Start_AnswersTheBrowser()
-        Using c As Connector = New Connector(17342).Start("")
+        Using c As Connector = WithIni(New Connector(17342), "TAPI.ini", "").Start("")
+            Assert.Contains("[Client]" & vbCrLf & "Dialer_Port=9295", File.ReadAllText(Path.Combine(c.IniFolder, "TAPI.ini")))
             Assert.EndsWith(vbCrLf & vbCrLf & "20", c.Request("GET_VERSION"))
             Dim sPage As String = c.Request("")
             Assert.StartsWith("HTTP/1.0 200 OK", sPage)
@@ -41,6 +42,155 @@ Public Class ConnectorTests
                 Xdotool("key --window " & sWindow & " Return")
             Next
             Assert.True(c.Program.WaitForExit(20000), "the program does not end")
+        End Using
+    End Sub
+
+    'C3: the notice before USVERSION, FOLDERINFO's pairs, OPEN, OPENFOLDER, fail:<payload>, PROCESSJS
+    <Fact>
+    Public Sub Process_OpensFilesThroughFolderPairs()
+        Dim sServer As String = Connector.NewFolder(), sLocal As String = Connector.NewFolder()
+        Dim sMissing As String = Path.Combine(sServer, "missing.txt")
+        File.WriteAllText(Path.Combine(sLocal, "a.txt"), "a")
+        Using c As Connector = New Connector(17413).Start()
+            Assert.Equal("ok", c.Send("OPEN", sMissing))
+            c.Request("USVERSION/13.0")
+            Assert.Equal("fail:" & Connector.Encrypt("OPEN") & "/" & Connector.Encrypt(sMissing), c.Send("OPEN", sMissing))
+            Assert.Equal("ok", c.Send("FOLDERINFO", "WIN>" & sServer.ToUpper & ">" & sLocal & "|1>2"))
+            Assert.Equal("ok", c.Send("OPEN", Path.Combine(sServer, "a.txt")))
+            Assert.True(Connector.WaitFor(Function() c.Output.Contains("explorer.exe " & Path.Combine(sLocal, "a.txt").Replace("/", "\"))), c.Output)
+            Assert.Equal("ok", c.Send("OPENFOLDER", Path.Combine(sServer, "a.txt")))
+            Assert.True(Connector.WaitFor(Function() c.Output.Contains("explorer.exe /select," & Path.Combine(sLocal, "a.txt").Replace("/", "\"))), c.Output)
+            Dim sAnswer As String = c.Request("PROCESSJS/" & Connector.Encrypt("OPENFOLDER") & "/" & Connector.Encrypt(sMissing) & "/7")
+            Assert.EndsWith("reply_msg('fail:" & Connector.Encrypt("OPENFOLDER") & "/" & Connector.Encrypt(sMissing) & "/7', '7');", sAnswer)
+        End Using
+    End Sub
+
+    'C3, C7: what is no valid hex, base64 or module answers "failed"; an unknown module only shows its notice
+    <Fact>
+    Public Sub Process_RefusesBadPayloads()
+        Using c As Connector = New Connector(17414).Start()
+            Assert.EndsWith(vbCrLf & "failed", c.Request("PROCESS/zz/zz"))
+            Assert.EndsWith(vbCrLf & "failed", c.Request("PROCESS/00112233445566778899AABBCCDDEEFF/" & Connector.Encrypt("x")))
+            Assert.Equal("failed", c.Send("MODULE", "a|1|0"))
+            Assert.Equal("ok", c.Send("MODULE", "1|1|999"))
+        End Using
+    End Sub
+
+    'C4: a protected document opens through a local copy; saved changes reach the server file
+    'unless that changed since it was opened
+    <Fact>
+    Public Sub OpenSec_SavesTheLocalCopyBack()
+        Dim sServerFile As String = Path.Combine(Connector.NewFolder(), "doc.txt")
+        File.WriteAllText(sServerFile, "v1")
+        Using c As Connector = New Connector(17415).Start()
+            c.Request("USVERSION/13.0")
+            Assert.Equal("ok", c.Send("OPENSEC1", sServerFile))
+            Dim sLocalFile As String = Path.Combine(c.IniFolder, "Temp", "Documents", "doc.txt")
+            Assert.True(Connector.WaitFor(Function() c.Output.Contains("doc.txt")), c.Output)
+            Assert.Equal("v1", File.ReadAllText(sLocalFile))
+
+            File.WriteAllText(sLocalFile, "v2")
+            File.SetLastWriteTime(sLocalFile, Now.AddMinutes(1))
+            Assert.True(Connector.WaitFor(Function() File.ReadAllText(sServerFile) = "v2"), "the change does not reach the server")
+
+            File.WriteAllText(sServerFile, "v3")
+            File.SetLastWriteTime(sServerFile, Now.AddMinutes(2))
+            File.WriteAllText(sLocalFile, "v4")
+            File.SetLastWriteTime(sLocalFile, Now.AddMinutes(3))
+            Assert.True(Connector.WaitFor(Function() Windows("Hinweis").Length > 0), "no notice of the server's change")
+            Assert.Equal("v3", File.ReadAllText(sServerFile))
+        End Using
+    End Sub
+
+    'C5: .doc through Word, .xls through Excel, saved as READONLY_<name> and opened from there
+    <Fact>
+    Public Sub OpenSecReadonly_OpensACopy()
+        Dim sFolder As String = Connector.NewFolder()
+        File.WriteAllText(Path.Combine(sFolder, "a.doc"), "doc")
+        File.WriteAllText(Path.Combine(sFolder, "b.xls"), "xls")
+        Using c As Connector = New Connector(17416).Start()
+            c.Request("USVERSION/13.0")
+            Assert.Equal("ok", c.Send("OPENSEC1READONLY", Path.Combine(sFolder, "a.doc")))
+            Assert.Equal("ok", c.Send("OPENSEC2READONLY", Path.Combine(sFolder, "b.xls")))
+            Dim sReadonly As String = Path.Combine(c.IniFolder, "Temp", "Readonly")
+            Assert.True(Connector.WaitFor(Function() c.Output.Contains("READONLY_a.doc") AndAlso c.Output.Contains("READONLY_b.xls")), c.Output)
+            Assert.Equal("doc", File.ReadAllText(Path.Combine(sReadonly, "READONLY_a.doc")))
+            Assert.Equal("xls", File.ReadAllText(Path.Combine(sReadonly, "READONLY_b.xls")))
+        End Using
+    End Sub
+
+    'Starts the connector with its dialer port at Port + 1000 and the TAPI client stand-in on it
+    Private Shared Function WithTapiClient(ByVal iPort As Integer) As Connector
+        Dim c As Connector = WithIni(New Connector(iPort), "TAPI.ini", "[Client]" & vbCrLf & "IncrementPortValue=1000" & vbCrLf)
+        c.Run(Path.Combine(Connector.ProgramFolder, "telephony.exe"), "0|" & (iPort + 1000))
+        Assert.True(Connector.WaitFor(Function() c.Output.Contains("listening")), c.Output)
+        c.Start()
+        Assert.True(Connector.WaitFor(Function() c.Output.Contains("received REGISTER_CONNECTOR")), c.Output)
+        Return c
+    End Function
+
+    'C6: a new user closes the running TAPI client and starts it anew with the module's fields
+    <Fact>
+    Public Sub Module0_StartsTelephony()
+        Using c As Connector = WithTapiClient(17417)
+            Dim oFirst As Process = Process.GetProcessesByName("telephony")(0)
+            Assert.Equal("ok", c.Send("MODULE", "5|1|0|18417|4|5|6|f7|f8|f9|f10|f11|f12|f13"))
+            Assert.True(oFirst.WaitForExit(10000), "the running TAPI client is not closed")
+            Assert.True(Connector.WaitFor(Function() c.Output.Contains("telephony.exe 17417|18417|5|f7|f8|f9|f10|f11|f12|f13 listening")), c.Output)
+        End Using
+    End Sub
+
+    'C7, C8: DIAL reaches the registered TAPI client, also after the link dropped
+    <Fact>
+    Public Sub Module100_DialsThroughTheTapiClient()
+        Using c As Connector = WithTapiClient(17418)
+            Assert.Equal("ok", c.Send("MODULE", "5|1|100|0301234"))
+            Assert.True(Connector.WaitFor(Function() c.Output.Contains("received DIAL|0301234")), c.Output)
+
+            Connector.KillAll("telephony")
+            c.Run(Path.Combine(Connector.ProgramFolder, "telephony.exe"), "0|18418")
+            Assert.True(Connector.WaitFor(Function() c.Output.Split(New String() {"received REGISTER_CONNECTOR"}, StringSplitOptions.None).Length = 3), c.Output)
+        End Using
+    End Sub
+
+    'C8: a port argument gets its own section in TAPI.ini
+    <Fact>
+    Public Sub PortArgument_WritesItsSection()
+        Using c As Connector = New Connector(17419).Start()
+            Dim sIni As String = File.ReadAllText(Path.Combine(c.IniFolder, "TAPI.ini"))
+            Assert.Contains("[Client]" & vbCrLf & "IncrementPortValue=0", sIni)
+            Assert.Contains("[17419]" & vbCrLf & "Dialer_Port=0", sIni)
+        End Using
+    End Sub
+
+    'C10: MODULE 200 ends a running Online-Viewer and starts it anew
+    <Fact>
+    Public Sub Module200_StartsTheOnlineViewer()
+        Using c As Connector = New Connector(17420).Start()
+            Dim oRunning As Process = c.Run(Path.Combine(Connector.ProgramFolder, "teamviewerqs.exe"), "")
+            Assert.True(Connector.WaitFor(Function() c.Output.Contains("teamviewerqs.exe ran")))
+            Assert.Equal("ok", c.Send("MODULE", "5|1|200"))
+            Assert.True(oRunning.HasExited)
+            Assert.Equal(3, c.Output.Split(New String() {"teamviewerqs.exe ran"}, StringSplitOptions.None).Length)
+        End Using
+    End Sub
+
+    'C11: a newer usInterfaces.dll in the data folder's updates_v7: on yes the update client starts
+    'from the local ini folder with the start arguments, and the connector ends
+    <Fact>
+    Public Sub Update_StartsTheUpdateClient()
+        Dim sData As String = Connector.NewFolder()
+        Dim sUpdates As String = Path.Combine(sData, "updates_v7")
+        Directory.CreateDirectory(sUpdates)
+        File.WriteAllText(Path.Combine(sUpdates, "usInterfaces.dll"), "")
+        File.SetLastWriteTime(Path.Combine(sUpdates, "usInterfaces.dll"), Now.AddDays(1))
+        File.Copy(Path.Combine(Connector.Root, "stubs", "explorer.exe"), Path.Combine(sUpdates, "update_client.exe"))
+        Using c As Connector = WithIni(New Connector(17421), "ustrich.ini", "[Path]" & vbCrLf & "DataPath=" & sData & vbCrLf).Start()
+            Assert.True(Connector.WaitFor(Function() Windows("selnoTor Connector 4VX Update").Length > 0), "no question")
+            Xdotool("key --window " & Windows("selnoTor Connector 4VX Update")(0) & " Return")
+            Assert.True(Connector.WaitFor(Function() c.Output.Contains("update_client.exe 17421|AUTOMATIC")), c.Output)
+            Assert.True(File.Exists(Path.Combine(c.IniFolder, "update_client.exe")))
+            Assert.True(c.Program.WaitForExit(20000), "the connector does not end")
         End Using
     End Sub
 

@@ -651,6 +651,7 @@ Public Class frmMain
             While client.Connected = True
                 'line
                 line = streamr.ReadLine
+                If line Is Nothing Then Throw New System.IO.IOException("Verbindung getrennt") 'Gegenstelle hat die Verbindung beendet: neu verbinden
             End While
         Catch
             If bOnShutdown = True Then Exit Sub
