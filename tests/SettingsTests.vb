@@ -1,0 +1,122 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports selnoTor.settings
+
+' The settings dialog's jobs (S1-S4 of JOBS.md), its form driven in this process under Xvfb, and
+' the rules of the connector's own settings and texts.
+Public Class SettingsTests
+    Private ReadOnly sIniFolder As String
+    Private ReadOnly sIniFile As String
+    Private ReadOnly sDataFolder As String = Connector.NewFolder()
+
+    Public Sub New()
+        Dim sAppData As String = Connector.NewFolder()
+        Environment.SetEnvironmentVariable("ALLUSERSPROFILE", sAppData)
+        sIniFolder = Path.Combine(sAppData, "selnoTor software GmbH", "TAPI")
+        Directory.CreateDirectory(sIniFolder)
+        sIniFile = Path.Combine(sIniFolder, "ustrich.ini")
+        File.WriteAllText(Path.Combine(sDataFolder, "usystem.ini"), "")
+        File.WriteAllText(sIniFile, "[Path]" & vbCrLf & "DataPath=" & sDataFolder & vbCrLf & "[System]" & vbCrLf & "ConTimeOut=5" & vbCrLf)
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal frm As Form, ByVal sName As String) As T
+        Return CType(frm.Controls.Find(sName, True)(0), T)
+    End Function
+
+    Private Shared Sub Raise(ByVal frm As Form, ByVal sHandler As String, ByVal e As EventArgs)
+        GetType(frmMain).GetMethod(sHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, New Object() {Nothing, e})
+    End Sub
+
+    Private Shared Function Shown() As frmMain
+        Dim frm As New frmMain
+        frm.Show()
+        Return frm
+    End Function
+
+    'S1: the data path and the timeout from ustrich.ini, checked; nothing changed yet
+    <Fact>
+    Public Sub Start_ShowsTheSettings()
+        Using frm As frmMain = Shown()
+            Assert.Equal(sDataFolder, Find(Of TextBox)(frm, "txtDatenpfad").Text)
+            Assert.Equal("5", Find(Of TextBox)(frm, "txtTimeout").Text)
+            Assert.Equal("Datenpfad wird überprüft...OK", Find(Of TextBox)(frm, "txtLog").Text)
+            Assert.False(Find(Of Button)(frm, "butUebernehmen").Enabled)
+        End Using
+    End Sub
+
+    'S2: leaving the field checks for usystem.ini; a wrong folder keeps Apply disabled
+    <Fact>
+    Public Sub DataPath_IsChecked()
+        Using frm As frmMain = Shown()
+            Dim txtDatenpfad As TextBox = Find(Of TextBox)(frm, "txtDatenpfad")
+            txtDatenpfad.Text = Connector.NewFolder()
+            Raise(frm, "txtDatenpfad_Leave", EventArgs.Empty)
+            Assert.EndsWith("Datenpfad-Problem. Der angegebene Datenpfad ist kein selnoTor-Datenordner.", Find(Of TextBox)(frm, "txtLog").Text)
+            Assert.False(Find(Of Button)(frm, "butUebernehmen").Enabled)
+
+            Dim sOther As String = Connector.NewFolder()
+            File.WriteAllText(Path.Combine(sOther, "usystem.ini"), "")
+            txtDatenpfad.Text = sOther
+            Raise(frm, "txtDatenpfad_Leave", EventArgs.Empty)
+            Assert.EndsWith("OK", Find(Of TextBox)(frm, "txtLog").Text)
+            Assert.True(Find(Of Button)(frm, "butUebernehmen").Enabled)
+        End Using
+    End Sub
+
+    'S3: the timeout takes digits only, two at most
+    <Fact>
+    Public Sub Timeout_TakesTwoDigits()
+        Using frm As frmMain = Shown()
+            Dim Typed As Func(Of String, Char, Boolean) = Function(sText, cKey)
+                                                              Find(Of TextBox)(frm, "txtTimeout").Text = sText
+                                                              Dim e As New KeyPressEventArgs(cKey)
+                                                              Raise(frm, "txtTimeout_KeyPress", e)
+                                                              Return Not e.Handled
+                                                          End Function
+            Assert.True(Typed("1", "2"c))
+            Assert.False(Typed("12", "3"c))
+            Assert.False(Typed("1", "a"c))
+            Assert.True(Typed("12", ChrW(8)))
+        End Using
+    End Sub
+
+    'S4: Apply writes the changed values and closes; Abbrechen closes without saving
+    <Fact>
+    Public Sub Apply_WritesTheSettings()
+        Using frm As frmMain = Shown()
+            Find(Of TextBox)(frm, "txtTimeout").Text = "7"
+            Find(Of Button)(frm, "butAbbrechen").PerformClick()
+            Assert.False(frm.Visible)
+            Assert.Contains("ConTimeOut=5", File.ReadAllText(sIniFile))
+        End Using
+        Using frm As frmMain = Shown()
+            Dim txtLog As TextBox = Find(Of TextBox)(frm, "txtLog")
+            Find(Of TextBox)(frm, "txtTimeout").Text = "7"
+            Find(Of Button)(frm, "butUebernehmen").PerformClick()
+            Assert.EndsWith("Einstellungen wurden übernommen.", txtLog.Text)
+            Assert.False(frm.Visible)
+        End Using
+        Dim sIni As String = File.ReadAllText(sIniFile)
+        Assert.Contains("ConTimeOut=7", sIni)
+        Assert.Contains("DataPath=" & sDataFolder, sIni)
+        Assert.Contains("ProgPath=" & Application.StartupPath, sIni)
+    End Sub
+
+    'C9: the connector shows the data-folder link only while the folder of ustrich.ini can be reached
+    <Fact>
+    Public Sub ConnectorDataPath_OnlyWhenReachable()
+        selnoTor.connector4vx.cAllgemein.ReadSettings(True)
+        Assert.Equal(sDataFolder, selnoTor.connector4vx.cAllgemein.m_DataPath)
+        Directory.Delete(sDataFolder, True)
+        selnoTor.connector4vx.cAllgemein.ReadSettings(False)
+        Assert.Equal("", selnoTor.connector4vx.cAllgemein.m_DataPath)
+    End Sub
+
+    'C11: the texts of the update questions come from language.xml; unknown ids and 0 give ""
+    <Fact>
+    Public Sub Language_FindsTexts()
+        Assert.Equal("Soll die Aktualisierung jetzt installiert werden?", selnoTor.connector4vx.cLanguage.GetLngString(2530))
+        Assert.Equal("", selnoTor.connector4vx.cLanguage.GetLngString(1))
+        Assert.Equal("", selnoTor.connector4vx.cLanguage.GetLngString(0))
+    End Sub
+End Class
