@@ -163,6 +163,27 @@ Public Class ConnectorTests
         End Using
     End Sub
 
+    'C9: Ctrl+Shift+Alt+F12 shows and hides the status log; Beenden asks, then ends
+    <Fact>
+    Public Sub Window_ShowsStatusLogAndEndsOnRequest()
+        Using c As Connector = New Connector(17422).Start()
+            Dim sWindow As String = Windows("selnoTor Connector 4VX")(0)
+            Dim Size As Func(Of String()) = Function() Xdotool("getwindowgeometry " & sWindow).Split(New String() {"Geometry: "}, StringSplitOptions.None)(1).Trim.Split("x"c)
+            Xdotool("windowfocus " & sWindow)
+            Xdotool("key --window " & sWindow & " ctrl+shift+alt+F12")
+            Assert.True(Connector.WaitFor(Function() Size()(1) = "420"), "the status log is not shown")
+            Xdotool("key --window " & sWindow & " ctrl+shift+alt+F12")
+            Assert.True(Connector.WaitFor(Function() Size()(1) <> "420"), "the status log is not hidden")
+
+            Xdotool("mousemove --window " & sWindow & " " & (CInt(Size()(0)) - 70) & " " & (CInt(Size()(1)) - 8) & " click 1")
+            Assert.True(Connector.WaitFor(Function() Windows("selnotor Connector 4VX beenden").Length > 0), "Beenden does not ask")
+            Dim sBox As String = Windows("selnotor Connector 4VX beenden")(0)
+            Xdotool("windowfocus " & sBox)
+            Xdotool("key --window " & sBox & " shift+Tab space")
+            Assert.True(c.Program.WaitForExit(20000), "the connector does not end")
+        End Using
+    End Sub
+
     'C10: MODULE 200 ends a running Online-Viewer and starts it anew
     <Fact>
     Public Sub Module200_StartsTheOnlineViewer()
