@@ -10,6 +10,8 @@ Public Class ConnectorTests
     Public Sub Start_AnswersTheBrowser()
         Using c As Connector = WithIni(New Connector(17342), "TAPI.ini", "").Start("")
             Assert.Contains("[Client]" & vbCrLf & "Dialer_Port=9295", File.ReadAllText(Path.Combine(c.IniFolder, "TAPI.ini")))
+            Assert.Single(Windows("Port: 17342"))
+            Assert.Single(Windows("Version 20.0.0.0"))
             Assert.EndsWith(vbCrLf & vbCrLf & "20", c.Request("GET_VERSION"))
             Dim sPage As String = c.Request("")
             Assert.StartsWith("HTTP/1.0 200 OK", sPage)
@@ -129,12 +131,20 @@ Public Class ConnectorTests
         Return c
     End Function
 
-    'C6: a new user closes the running TAPI client and starts it anew with the module's fields
+    'C6: a new user deletes old temp files, closes the running TAPI client and starts it anew
+    'with the module's fields
     <Fact>
     Public Sub Module0_StartsTelephony()
         Using c As Connector = WithTapiClient(17417)
             Dim oFirst As Process = Process.GetProcessesByName("telephony")(0)
+            Dim sTemp As String = Path.Combine(c.IniFolder, "Temp")
+            Directory.CreateDirectory(sTemp)
+            File.WriteAllText(Path.Combine(sTemp, "old.txt"), "")
+            File.SetLastWriteTime(Path.Combine(sTemp, "old.txt"), Now.AddDays(-15))
+            File.WriteAllText(Path.Combine(sTemp, "new.txt"), "")
             Assert.Equal("ok", c.Send("MODULE", "5|1|0|18417|4|5|6|f7|f8|f9|f10|f11|f12|f13"))
+            Assert.False(File.Exists(Path.Combine(sTemp, "old.txt")), "the old temp file is kept")
+            Assert.True(File.Exists(Path.Combine(sTemp, "new.txt")))
             Assert.True(oFirst.WaitForExit(10000), "the running TAPI client is not closed")
             Assert.True(Connector.WaitFor(Function() c.Output.Contains("telephony.exe 17417|18417|5|f7|f8|f9|f10|f11|f12|f13 listening")), c.Output)
         End Using
@@ -175,7 +185,7 @@ Public Class ConnectorTests
             Xdotool("key --window " & sWindow & " ctrl+shift+alt+F12")
             Assert.True(Connector.WaitFor(Function() Size()(1) <> "420"), "the status log is not hidden")
 
-            Xdotool("mousemove --window " & sWindow & " " & (CInt(Size()(0)) - 70) & " " & (CInt(Size()(1)) - 8) & " click 1")
+            Click("Beenden")
             Assert.True(Connector.WaitFor(Function() Windows("selnotor Connector 4VX beenden").Length > 0), "Beenden does not ask")
             Dim sBox As String = Windows("selnotor Connector 4VX beenden")(0)
             Xdotool("windowfocus " & sBox)
@@ -184,7 +194,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C10: MODULE 200 ends a running Online-Viewer and starts it anew
+    'C10: MODULE 200 ends a running Online-Viewer and starts it anew; so does the button
     <Fact>
     Public Sub Module200_StartsTheOnlineViewer()
         Using c As Connector = New Connector(17420).Start()
@@ -193,6 +203,9 @@ Public Class ConnectorTests
             Assert.Equal("ok", c.Send("MODULE", "5|1|200"))
             Assert.True(oRunning.HasExited)
             Assert.Equal(3, c.Output.Split(New String() {"teamviewerqs.exe ran"}, StringSplitOptions.None).Length)
+
+            Click("Online-Viewer")
+            Assert.True(Connector.WaitFor(Function() c.Output.Split(New String() {"teamviewerqs.exe ran"}, StringSplitOptions.None).Length = 4), "the button does not start the Online-Viewer")
         End Using
     End Sub
 
@@ -218,6 +231,12 @@ Public Class ConnectorTests
     Private Shared Function Windows(ByVal sTitle As String) As String()
         Return Xdotool("search --name ""^" & sTitle & "$""").Split(New Char() {ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)
     End Function
+
+    'Under Mono each control is an X window named by its text; the top row of a button is the part
+    'that the connector's short window always shows
+    Private Shared Sub Click(ByVal sControl As String)
+        Xdotool("mousemove --window " & Windows(sControl)(0) & " 5 1 click 1")
+    End Sub
 
     Private Shared Function Xdotool(ByVal sArguments As String) As String
         Dim p As Process = Process.Start(New ProcessStartInfo("xdotool", sArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
