@@ -8,21 +8,21 @@ Public Class cIO
     'Temp-Ordner des Programms im gemeinsamen AppData-Ordner, jeweils mit "\" am Ende
     Public Class GetPath
         Public Shared Function Temp() As String
-            Dim sAppDataPath As String = cSettings.GetAppDataPath()
-            If sAppDataPath = "" Then Return ""
-            Return sAppDataPath & "Temp\"
+            Return SubFolder(cSettings.GetAppDataPath(), "Temp\")
         End Function
         Public Shared Function TempDocuments() As String
-            If Temp() = "" Then Return ""
-            Return Temp() & "Documents\"
+            Return SubFolder(Temp(), "Documents\")
         End Function
         Public Shared Function TempTemplates() As String
-            If Temp() = "" Then Return ""
-            Return Temp() & "Templates\"
+            Return SubFolder(Temp(), "Templates\")
         End Function
         Public Shared Function TempReadonly() As String
-            If Temp() = "" Then Return ""
-            Return Temp() & "Readonly\"
+            Return SubFolder(Temp(), "Readonly\")
+        End Function
+        'Unterordner, "" wenn der Ordner fehlt
+        Private Shared Function SubFolder(ByVal sFolder As String, ByVal sName As String) As String
+            If sFolder = "" Then Return ""
+            Return sFolder & sName
         End Function
     End Class
 
