@@ -112,11 +112,31 @@ Public Class SettingsTests
         Assert.Equal("", selnoTor.connector4vx.cAllgemein.m_DataPath)
     End Sub
 
-    'C11: the texts of the update questions come from language.xml; unknown ids and 0 give ""
+    'C11: the texts of the update questions come from language.xml; unknown ids and 0 give "";
+    '"%r " becomes a line break, %1 and %2 take the parameters, another language falls back to S001
     <Fact>
-    Public Sub Language_FindsTexts()
+    Public Sub Language_FindsTextsAndFillsMarkers()
         Assert.Equal("Soll die Aktualisierung jetzt installiert werden?", selnoTor.connector4vx.cLanguage.GetLngString(2530))
         Assert.Equal("", selnoTor.connector4vx.cLanguage.GetLngString(1))
         Assert.Equal("", selnoTor.connector4vx.cLanguage.GetLngString(0))
+
+        Dim tCaptions As New Data.DataTable("Captions")
+        tCaptions.Columns.Add("ID", GetType(Integer))
+        tCaptions.Columns.Add("S001")
+        tCaptions.Columns.Add("S002")
+        tCaptions.Rows.Add(1, "a%r b %1 %2", DBNull.Value)
+        tCaptions.Rows.Add(2, "x", "y")
+        Dim fView As FieldInfo = GetType(selnoTor.connector4vx.cLanguage).GetField("dv", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim oShipped As Object = fView.GetValue(Nothing)
+        fView.SetValue(Nothing, New Data.DataView(tCaptions) With {.Sort = "ID"})
+        Try
+            Assert.Equal("a" & vbCr & "b P Q", selnoTor.connector4vx.cLanguage.GetLngString(1, New String() {"P", "Q"}))
+            selnoTor.connector4vx.cAllgemein.LanguageID = 2
+            Assert.Equal("a" & vbCr & "b %1 %2", selnoTor.connector4vx.cLanguage.GetLngString(1))
+            Assert.Equal("y", selnoTor.connector4vx.cLanguage.GetLngString(2))
+        Finally
+            selnoTor.connector4vx.cAllgemein.LanguageID = 0
+            fView.SetValue(Nothing, oShipped)
+        End Try
     End Sub
 End Class
