@@ -92,11 +92,12 @@ Public Class cIO
     ''' unverändert ist. Die Arrays halten je geöffneter Datei Serverpfad, Schreibzeit und Stufe.
     ''' </summary>
     Public Shared Sub OpenSaveFile(ByVal sFile As String, ByVal iSecurityLevel As Integer, ByRef sOpenedFiles() As String, ByRef dLastWriteTimeServer() As Date, ByRef iSecurityLevelServer() As Integer)
-        Dim sLocalFile As String = GetPath.TempDocuments() & GetFileNameFromPath(sFile)
+        Dim sLocalFolder As String = GetPath.TempDocuments()
+        Dim sLocalFile As String = sLocalFolder & GetFileNameFromPath(sFile)
         Dim i As Integer
 
         Try
-            System.IO.Directory.CreateDirectory(GetPath.TempDocuments())
+            System.IO.Directory.CreateDirectory(sLocalFolder)
             System.IO.File.Copy(sFile, sLocalFile, True)
 
             If sOpenedFiles Is Nothing Then i = 0 Else i = sOpenedFiles.Length
@@ -112,14 +113,16 @@ Public Class cIO
         End Try
 
         Dim dLastWriteTimeLocal As Date = System.IO.File.GetLastWriteTime(sLocalFile)
+        Dim dWriteTime As Date
         If OpenFile(sLocalFile) = False Then Exit Sub
 
         'Lokale Kopie überwachen, solange sie besteht
         While System.IO.File.Exists(sLocalFile)
             Threading.Thread.Sleep(1000)
             Try
-                If System.IO.File.GetLastWriteTime(sLocalFile) <> dLastWriteTimeLocal Then
-                    dLastWriteTimeLocal = System.IO.File.GetLastWriteTime(sLocalFile)
+                dWriteTime = System.IO.File.GetLastWriteTime(sLocalFile)
+                If dWriteTime <> dLastWriteTimeLocal Then
+                    dLastWriteTimeLocal = dWriteTime
 
                     If System.IO.File.GetLastWriteTime(sFile) <> dLastWriteTimeServer(i) Then
                         ShowMessage("Die Datei wurde inzwischen auf dem Server geändert und wird nicht überschrieben:" & vbNewLine & sFile & vbNewLine & vbNewLine & "Ihre Änderungen liegen in:" & vbNewLine & sLocalFile, "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
