@@ -65,10 +65,10 @@ Public Class Connector
         Return bCondition()
     End Function
 
-    'GET /<sPath>: the whole answer, "" when nothing answers
-    Public Function Request(ByVal sPath As String) As String
+    'GET /<sPath> on sHost: the whole answer, "" when nothing answers
+    Public Function Request(ByVal sPath As String, Optional ByVal sHost As String = "127.0.0.1") As String
         Try
-            Using client As New Net.Sockets.TcpClient("127.0.0.1", Port)
+            Using client As New Net.Sockets.TcpClient(sHost, Port)
                 client.ReceiveTimeout = 30000
                 Dim bytes() As Byte = Text.Encoding.ASCII.GetBytes("GET /" & sPath & " HTTP/1.0" & vbCrLf & vbCrLf)
                 client.GetStream().Write(bytes, 0, bytes.Length)

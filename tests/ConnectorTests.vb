@@ -5,7 +5,7 @@ Public Class ConnectorTests
         Return c
     End Function
 
-    'C1, C2: start without a port argument, the page, the version and the 404s
+    'C1, C2: start without a port argument, the page, the version and the 404s, on this machine alone
     <Fact>
     Public Sub Start_AnswersTheBrowser()
         Using c As Connector = WithIni(New Connector(17342), "TAPI.ini", "").Start("")
@@ -22,6 +22,12 @@ Public Class ConnectorTests
             Assert.StartsWith("HTTP/1.0 404", c.Request("UNKNOWN"))
             Assert.Equal("HTTP/1.0 200 OK" & vbCrLf & vbCrLf, c.Request("USVERSION/13.0"))
             Assert.Equal("HTTP/1.0 200 OK" & vbCrLf & vbCrLf, c.Request("USVERSIONJS/13.0"))
+            'only this machine's browser: the machine's network addresses get no answer
+            For Each ni As Net.NetworkInformation.NetworkInterface In Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
+                For Each ua As Net.NetworkInformation.UnicastIPAddressInformation In ni.GetIPProperties().UnicastAddresses
+                    If Not Net.IPAddress.IsLoopback(ua.Address) Then Assert.Equal("", c.Request("GET_VERSION", ua.Address.ToString))
+                Next
+            Next
         End Using
     End Sub
 

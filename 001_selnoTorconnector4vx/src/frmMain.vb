@@ -692,7 +692,7 @@ Public Class frmMain
     Private Sub TcpListenerMain()
         Dim iPort As Integer
         Try
-            Dim ipaLocal As System.Net.IPAddress = System.Net.IPAddress.Any
+            Dim ipaLocal As System.Net.IPAddress = System.Net.IPAddress.Loopback 'nur der Browser dieses Rechners
             If iPortFromCommandLine = 0 Then
                 iPort = 17342
             Else
