@@ -186,7 +186,7 @@ Public Class cSettings
         sData = sData.Substring(0, lData)
         sData = sData.Trim
 
-        If sData <> "" Then
+        If lData = 0 Then
             bError = True
         End If
 
