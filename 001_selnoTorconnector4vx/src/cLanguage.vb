@@ -57,10 +57,10 @@ Public Class cLanguage
     End Function
     Private Shared Function InitLanguageData() As Boolean
         Try
-            Dim sFile As Stream
-            sFile = Assembly.GetExecutingAssembly().GetManifestResourceStream("selnoTor.connector4vx.language.xml")
-            ds.Clear()
-            ds.ReadXml(sFile)
+            Using sFile As Stream = Assembly.GetExecutingAssembly().GetManifestResourceStream("selnoTor.connector4vx.language.xml")
+                ds.Clear()
+                ds.ReadXml(sFile)
+            End Using
 
             dv = New DataView
             dv.Table = ds.Tables("Captions")
