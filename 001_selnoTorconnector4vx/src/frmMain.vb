@@ -420,15 +420,15 @@ Public Class frmMain
         thWebInterfaceMain.IsBackground = True
         thWebInterfaceMain.Start()
         '##########################################
-        Dim sAppDataPath As String = cSettings.GetAppDataPath() & "TAPI.ini"
-        cSettings.sINI_File = sAppDataPath
+        Dim sTapiIniFile As String = cSettings.GetAppDataPath() & "TAPI.ini"
+        cSettings.sINI_File = sTapiIniFile
 
-        If System.IO.File.Exists(sAppDataPath) = False AndAlso iPortFromCommandLine <> 0 AndAlso cSettings.GetIniItem("IncrementPortValue", "Client") = "" Then
+        If System.IO.File.Exists(sTapiIniFile) = False AndAlso iPortFromCommandLine <> 0 AndAlso cSettings.GetIniItem("IncrementPortValue", "Client") = "" Then
             cSettings.WriteIniItem("IncrementPortValue", "0", "Client")
         End If
 
         'Check dialer_port
-        If System.IO.File.Exists(sAppDataPath) = True Then
+        If System.IO.File.Exists(sTapiIniFile) = True Then
             If iPortFromCommandLine = 0 Then
                 sDialer_Port = cSettings.GetIniItem("Dialer_Port", "Client")
                 If sDialer_Port = "" Then
@@ -759,14 +759,14 @@ Public Class frmMain
         sProcessData = ""
 
         data = data.Trim
-        Dim data_UcCase As String
-        data_UcCase = data.ToUpper
+        Dim data_UpperCase As String
+        data_UpperCase = data.ToUpper
 
-        If data_UcCase.StartsWith("GET ") Then
-            start = data_UcCase.IndexOf("/")
+        If data_UpperCase.StartsWith("GET ") Then
+            start = data_UpperCase.IndexOf("/")
             If start > 3 Then
                 Dim substring As String
-                substring = data_UcCase.Substring(start + 1)
+                substring = data_UpperCase.Substring(start + 1)
                 [end] = substring.IndexOf(" ")
                 If [end] > -1 Then
                     substring = substring.Substring(0, [end])
@@ -844,21 +844,19 @@ Public Class frmMain
         Return bWebVersionChecked
     End Function
     Private Sub ReadInterfaceData()
-        Dim iNums As Integer
-
-        Dim iFiles(2) As String
+        Dim sFiles(2) As String
 
         Dim sData As String = ""
-        iFiles(0) = "html.txt"
+        sFiles(0) = "html.txt"
 
         sData = ""
 
         Try
             Dim FileStream As System.IO.Stream
-            FileStream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("selnoTor.connector4vx." & iFiles(iNums))
+            FileStream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("selnoTor.connector4vx." & sFiles(0))
 
             If FileStream Is Nothing Then
-                MessageBox.Show("Die Datei '" & iFiles(iNums) & "' konnte nicht gefunden werden")
+                MessageBox.Show("Die Datei '" & sFiles(0) & "' konnte nicht gefunden werden")
                 Exit Sub
             End If
 
@@ -1012,9 +1010,9 @@ Public Class frmMain
         ni.Visible = True
     End Sub
     Private Shared Function ProcessData(ByVal sProcessDataEncrypted As String, ByRef sFileNotExists As String, ByRef sTheId As String) As Boolean
-        Dim iArgsSplit() As String = sProcessDataEncrypted.Split("/")
+        Dim sArgsSplit() As String = sProcessDataEncrypted.Split("/")
 
-        If sProcessDataEncrypted.Length > 1 AndAlso iArgsSplit.Length > 1 Then
+        If sProcessDataEncrypted.Length > 1 AndAlso sArgsSplit.Length > 1 Then
             Dim sProcess, sData As String
             Dim bytesAction() As Byte
             Dim bytesData() As Byte
@@ -1022,15 +1020,15 @@ Public Class frmMain
             Dim sConvertToHex_Action As String = ""
             Dim sConvertToHex_Data As String = ""
 
-            sProcess = DCPD(iArgsSplit(0)).Trim
+            sProcess = DCPD(sArgsSplit(0)).Trim
 
             If sProcess <> "" Then
 
                 If cAllgemein.bShowStatus = True Then
                     Try
                         bytesAction = System.Text.Encoding.ASCII.GetBytes(sProcess)
-                        For Each bytess As Byte In bytesAction
-                            sConvertToHex_Action &= bytess.ToString("x").ToUpper & " "
+                        For Each byteAction As Byte In bytesAction
+                            sConvertToHex_Action &= byteAction.ToString("x").ToUpper & " "
                         Next
                         RaiseEvent RefreshStatus("Action: " & sConvertToHex_Action)
                     Catch ex As Exception
@@ -1038,14 +1036,14 @@ Public Class frmMain
                     End Try
                 End If
 
-                sData = DCPD(iArgsSplit(1)).Trim
+                sData = DCPD(sArgsSplit(1)).Trim
 
                 If sData <> "" Then
                     If cAllgemein.bShowStatus = True Then
                         Try
                             bytesData = System.Text.Encoding.ASCII.GetBytes(sData)
-                            For Each bytesd As Byte In bytesData
-                                sConvertToHex_Data &= bytesd.ToString("x").ToUpper & " "
+                            For Each byteData As Byte In bytesData
+                                sConvertToHex_Data &= byteData.ToString("x").ToUpper & " "
                             Next
                             RaiseEvent RefreshStatus("Data: " & sConvertToHex_Data)
                         Catch ex As Exception
@@ -1053,7 +1051,7 @@ Public Class frmMain
                         End Try
                     End If
 
-                    If iArgsSplit.Length >= 3 Then sTheId = iArgsSplit(2).Trim
+                    If sArgsSplit.Length >= 3 Then sTheId = sArgsSplit(2).Trim
 
                     '########################################################################
                     Select Case sProcess.ToUpper
@@ -1222,12 +1220,12 @@ Public Class frmMain
                             '4/Dialer_Port
                             '5/user.Nummer
                             '6/user.LfdNr_AktUser
-                            Dim sSplit_() As String = sData.Split("|")
-                            If sSplit_.Length > 1 Then
+                            Dim sSplit() As String = sData.Split("|")
+                            If sSplit.Length > 1 Then
                                 Dim i As Integer
-                                For i = 0 To sSplit_.Length - 1
+                                For i = 0 To sSplit.Length - 1
                                     If i < 3 Then
-                                        If IsNumeric(sSplit_(i)) = False Then Return False
+                                        If IsNumeric(sSplit(i)) = False Then Return False
                                     Else
                                         'nicht numerisch im Data-Bereich
                                     End If
@@ -1237,9 +1235,9 @@ Public Class frmMain
                                 Dim iLfdNr_AktUser As Integer
                                 Dim iModule As Integer
                                 Dim sModuleName As String = ""
-                                iUserNummer = CType(sSplit_(0), Integer)
-                                iLfdNr_AktUser = CType(sSplit_(1), Integer)
-                                iModule = CType(sSplit_(2), Integer)
+                                iUserNummer = CType(sSplit(0), Integer)
+                                iLfdNr_AktUser = CType(sSplit(1), Integer)
+                                iModule = CType(sSplit(2), Integer)
 
                                 If iModule = 10 AndAlso WebVersionChecked() = False Then Return True
                                 '###############################################################
@@ -1261,12 +1259,12 @@ Public Class frmMain
 
                                         If cSettings.sDialer_Port = "" Then Return True
 
-                                        If sSplit_.Length > 13 Then
+                                        If sSplit.Length > 13 Then
                                             'Letzter Znahl Params für dieses Modul muss bei Dialer_Port anfangen, Danach für jedes Outlook-File ein Eintrag in Length
                                             sProcessDataEncrypted = cSettings.sConnector_Port & "|" & cSettings.sDialer_Port & "|" & iUserNummer
-                                            For i = 7 To sSplit_.Length
-                                                If sSplit_.Length > i Then
-                                                    sProcessDataEncrypted &= "|" & cConvert.ConvertToString(sSplit_(i))
+                                            For i = 7 To sSplit.Length
+                                                If sSplit.Length > i Then
+                                                    sProcessDataEncrypted &= "|" & cConvert.ConvertToString(sSplit(i))
                                                 End If
                                             Next i
                                             sModuleName = "telephony.exe"
@@ -1282,8 +1280,8 @@ Public Class frmMain
                                     Case 24 'selnoTor Construct
 
                                     Case 100 'selnoTor SafeDial
-                                        If sSplit_.Length > 3 Then
-                                            CallNumber(sSplit_(3))
+                                        If sSplit.Length > 3 Then
+                                            CallNumber(sSplit(3))
                                         End If
 
                                         Return True
@@ -1554,20 +1552,20 @@ Public Class frmMain
         Catch
         End Try
     End Sub
-    Private Shared Function DCPD(ByVal texti As String) As String
+    Private Shared Function DCPD(ByVal sHexText As String) As String
         Dim Crypt As New System.Security.Cryptography.RijndaelManaged()
 
         Dim CRS As System.Security.Cryptography.CryptoStream
         Dim b() As Byte
-        Dim bits As String
+        Dim sDecryptedRaw As String
         Dim numBytes As Integer
 
-        Dim bit As Integer
+        Dim iCharCode As Integer
         Dim decrypted As String
 
         Dim bytes() As Byte
 
-        bytes = HexToBytes(texti)
+        bytes = HexToBytes(sHexText)
         If bytes Is Nothing Then Return ""
 
         Dim key As String = "YOUR-16-CHAR-KEY"
@@ -1583,14 +1581,14 @@ Public Class frmMain
 
         ReDim b(bytes.Length - 1)
         numBytes = CRS.Read(b, 0, b.Length)
-        bits = System.Text.Encoding.UTF8.GetString(b)
+        sDecryptedRaw = System.Text.Encoding.UTF8.GetString(b)
 
-        For i As Integer = 0 To bits.Length - 1
-            If bits(i) <> Chr(0) Then
-                bit = Asc(bits(i))
+        For i As Integer = 0 To sDecryptedRaw.Length - 1
+            If sDecryptedRaw(i) <> Chr(0) Then
+                iCharCode = Asc(sDecryptedRaw(i))
 
-                If bit = 43 Or bit = 61 Or (bit > 46 And bit < 58) Or (bit > 64 And bit < 91) Or (bit > 96 And bit < 123) Then
-                    decrypted &= bits(i)
+                If iCharCode = 43 Or iCharCode = 61 Or (iCharCode > 46 And iCharCode < 58) Or (iCharCode > 64 And iCharCode < 91) Or (iCharCode > 96 And iCharCode < 123) Then
+                    decrypted &= sDecryptedRaw(i)
                 End If
             End If
         Next
@@ -1863,7 +1861,7 @@ Public Class frmMain
 
 
             Dim numberOfBytesRead As Integer
-            Dim requestBytes() As Byte
+            Dim responseBytes() As Byte
 
             Dim uwiAnswer As UWI_Answer
 
@@ -1893,8 +1891,8 @@ Public Class frmMain
                     dataToSend = GetDataToSend(UwiType, uwiAnswer, sFileNotExists, sTheId)
 
                     If dataToSend <> "" Then
-                        requestBytes = System.Text.Encoding.ASCII.GetBytes(dataToSend)
-                        stream.Write(requestBytes, 0, requestBytes.Length)
+                        responseBytes = System.Text.Encoding.ASCII.GetBytes(dataToSend)
+                        stream.Write(responseBytes, 0, responseBytes.Length)
                         stream.Flush()
                         stream.Close()
 
