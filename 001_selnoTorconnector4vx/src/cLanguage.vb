@@ -9,7 +9,6 @@ Public Class cLanguage
         End If
 
         Dim myID As Integer
-        Dim myRowfilder As Object
         Dim lng As Integer
 
         lng = cAllgemein.LanguageID
@@ -21,8 +20,7 @@ Public Class cLanguage
                 Return String.Empty
             End If
         End If
-        myRowfilder = CaptionID
-        myID = dv.Find(myRowfilder)
+        myID = dv.Find(CaptionID)
         If myID = -1 Then
             Return String.Empty
         End If
@@ -32,10 +30,10 @@ Public Class cLanguage
 
         If lng = 0 Then
             result = myRowResult
-        ElseIf dv.Item(myID).Item(CStr(Format(lng, "S00#"))) Is System.DBNull.Value Then
+        ElseIf dv.Item(myID).Item(Format(lng, "S00#")) Is System.DBNull.Value Then
             result = myRowResult
         Else
-            result = dv.Item(myID).Item(CStr(Format(lng, "S00#")))
+            result = dv.Item(myID).Item(Format(lng, "S00#"))
         End If
 
         ' The marker includes its trailing space, which is removed together with it.

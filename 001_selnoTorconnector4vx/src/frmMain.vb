@@ -360,7 +360,7 @@ Public Class frmMain
             If IsNumeric(sArg1) = True Then
                 iPortFromCommandLine = CType(sArg1, Integer)
                 Try
-                    iPortFromCommandLine = Math.Abs(CType(Fix(Val(iPortFromCommandLine)), Integer))
+                    iPortFromCommandLine = Math.Abs(iPortFromCommandLine)
                     If iPortFromCommandLine > 65535 Then
                         MessageBox.Show("Ungültiger Connector-Port: " & iPortFromCommandLine & " (maximaler Wert: 65535)", sServerDescription, MessageBoxButtons.OK, MessageBoxIcon.Error)
                         CloseApp() : Exit Sub
@@ -698,7 +698,7 @@ Public Class frmMain
             Else
                 iPort = iPortFromCommandLine
             End If
-            sNotifyIconText = "selnoTor Connector 4VX" & vbNewLine & "(Port: " & iPort & ")"
+            sNotifyIconText = sServerDescription & vbNewLine & "(Port: " & iPort & ")"
             ni.Text = sNotifyIconText
 
             Dim bOpacityOnStartup As Boolean
@@ -1264,7 +1264,7 @@ Public Class frmMain
                                             sProcessDataEncrypted = cSettings.sConnector_Port & "|" & cSettings.sDialer_Port & "|" & iUserNummer
                                             For i = 7 To sSplit.Length
                                                 If sSplit.Length > i Then
-                                                    sProcessDataEncrypted &= "|" & cConvert.ConvertToString(sSplit(i))
+                                                    sProcessDataEncrypted &= "|" & sSplit(i)
                                                 End If
                                             Next i
                                             sModuleName = "telephony.exe"
@@ -1375,16 +1375,14 @@ Public Class frmMain
     End Sub
     '###############################################################
     Private Shared Sub OpenSaveFileThread(ByVal sOpenSaveFileParams As String)
-        Dim sOriginal As String = sOpenSaveFileParams
-        Dim sSplit() As String = sOriginal.Split("|")
+        Dim sSplit() As String = sOpenSaveFileParams.Split("|")
         Dim sFile As String = sSplit(0)
         Dim iSecurityLevel As Integer = CType(sSplit(1), Integer)
 
         cIO.OpenSaveFile(sFile, iSecurityLevel, sOpenedFiles, dLastWriteTimeServer, iSecurityLevelServer)
     End Sub
     Private Shared Sub OpenReadonlyFileThread(ByVal sOpenReadonlyFileParams As String)
-        Dim sOriginal As String = sOpenReadonlyFileParams
-        Dim sSplit() As String = sOriginal.Split("|")
+        Dim sSplit() As String = sOpenReadonlyFileParams.Split("|")
         Dim sFile As String = sSplit(0)
         Dim iSecurityLevel As Integer = CType(sSplit(1), Integer)
 
@@ -1576,7 +1574,7 @@ Public Class frmMain
         Crypt.Padding = System.Security.Cryptography.PaddingMode.None
 
         Dim encryptor As System.Security.Cryptography.ICryptoTransform = Crypt.CreateDecryptor()
-        Dim inStream As Object = New System.IO.MemoryStream(bytes)
+        Dim inStream As New System.IO.MemoryStream(bytes)
         CRS = New System.Security.Cryptography.CryptoStream(inStream, encryptor, System.Security.Cryptography.CryptoStreamMode.Read)
 
         ReDim b(bytes.Length - 1)
@@ -1669,7 +1667,7 @@ Public Class frmMain
         If bTeamViewerIsStarting = True Then Exit Sub
         bTeamViewerIsStarting = True
 
-        sOpenFileTeamViewer = Application.StartupPath & "\teamviewerqs.exe"
+        sOpenFileTeamViewer = Application.StartupPath & "\" & sTeamViewerFileName
         If System.IO.File.Exists(sOpenFileTeamViewer) = True Then
             'Startformular öffnen
             Dim formOnlineviewerStatus As New frmOnlineViewerStatus
@@ -1872,7 +1870,7 @@ Public Class frmMain
                 Do
                     numberOfBytesRead = stream.Read(request, 0, request.Length)
                     sSingleRead = System.Text.Encoding.ASCII.GetString(request, 0, numberOfBytesRead)
-                    sAllRead &= cConvert.ConvertToString(sSingleRead).Trim
+                    sAllRead &= sSingleRead.Trim
                 Loop While stream.DataAvailable
 
                 If sAllRead <> "" Then
