@@ -176,10 +176,7 @@ Public Class frmMain
     Private Sub butUebernehmen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butUebernehmen.Click
         Me.Cursor = Cursors.WaitCursor
 
-        Dim sRemoteFile As String = ""
         Dim bReadIniChanged As Boolean = False
-        Dim bWriteIniChanged As Boolean = False
-        Dim bErrorFlag As Boolean = False
 
         bReadIniChanged = SettingsChanged()
 
