@@ -94,7 +94,7 @@ Public Class cSettings
         End While
 
         ' The subfolder name is fixed, so all installations on one machine share the same folder.
-        Dim sAppPathHash As String = "TAPI"
+        Dim sAppDataFolderName As String = "TAPI"
         Try
             sPath = cSettings.GetSpecialFolder(cSettings.CSIDLS.CSIDL_COMMON_APPDATA, True, True)
         Catch ex As Exception
@@ -110,7 +110,7 @@ Public Class cSettings
         sPath &= "\selnoTor software GmbH\"
 
         'Appdata Ordner anlegen wenn noch nicht verfügbar
-        sPath &= sAppPathHash & "\"
+        sPath &= sAppDataFolderName & "\"
 
         ' Access rules are applied only when the folder is created. An existing folder keeps
         ' whatever rights it already has.
