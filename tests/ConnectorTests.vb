@@ -1,11 +1,11 @@
-' The connector's jobs (C1-C11 of JOBS.md), run through the program as a user starts it.
+' The connector's jobs, run through the program as a user starts it.
 Public Class ConnectorTests
     Private Shared Function WithIni(ByVal c As Connector, ByVal sFile As String, ByVal sText As String) As Connector
         File.WriteAllText(Path.Combine(c.IniFolder, sFile), sText)
         Return c
     End Function
 
-    'C1, C2: start without a port argument, the page, the version and the 404s, on this machine alone
+    'Start without a port argument, the page, the version and the 404s, on this machine alone
     <Fact>
     Public Sub Start_AnswersTheBrowser()
         Using c As Connector = WithIni(New Connector(17342), "TAPI.ini", "").Start("")
@@ -31,7 +31,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C1: outside the program folder and with a port over 65535 an error box, no listener
+    'Outside the program folder and with a port over 65535 an error box, no listener
     <Theory>
     <InlineData("70000", "selnoTor Connector 4VX")>
     <InlineData("17411", "Fehler")>
@@ -53,7 +53,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C3: the notice before USVERSION, FOLDERINFO's pairs, OPEN, OPENFOLDER, fail:<payload>, PROCESSJS
+    'The notice before USVERSION, FOLDERINFO's pairs, OPEN, OPENFOLDER, fail:<payload>, PROCESSJS
     <Fact>
     Public Sub Process_OpensFilesThroughFolderPairs()
         Dim sServer As String = Connector.NewFolder(), sLocal As String = Connector.NewFolder()
@@ -73,7 +73,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C3, C7: what is no valid hex, base64 or module answers "failed"; an unknown module only shows its notice
+    'What is no valid hex, base64 or module answers "failed"; an unknown module only shows its notice
     <Fact>
     Public Sub Process_RefusesBadPayloads()
         Using c As Connector = New Connector(17414).Start()
@@ -84,7 +84,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C4: a protected document opens through a local copy; saved changes reach the server file
+    'A protected document opens through a local copy; saved changes reach the server file
     'unless that changed since it was opened
     <Fact>
     Public Sub OpenSec_SavesTheLocalCopyBack()
@@ -110,7 +110,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C5: .doc through Word, .xls through Excel, saved as READONLY_<name> and opened from there
+    '.doc through Word, .xls through Excel, saved as READONLY_<name> and opened from there
     <Fact>
     Public Sub OpenSecReadonly_OpensACopy()
         Dim sFolder As String = Connector.NewFolder()
@@ -137,7 +137,7 @@ Public Class ConnectorTests
         Return c
     End Function
 
-    'C6: a new user deletes old temp files, closes the running TAPI client and starts it anew
+    'A new user deletes old temp files, closes the running TAPI client and starts it anew
     'with the module's fields
     <Fact>
     Public Sub Module0_StartsTelephony()
@@ -156,7 +156,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C7, C8: DIAL reaches the registered TAPI client, also after the link dropped
+    'DIAL reaches the registered TAPI client, also after the link dropped
     <Fact>
     Public Sub Module100_DialsThroughTheTapiClient()
         Using c As Connector = WithTapiClient(17418)
@@ -169,7 +169,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C8: a port argument gets its own section in TAPI.ini
+    'A port argument gets its own section in TAPI.ini
     <Fact>
     Public Sub PortArgument_WritesItsSection()
         Using c As Connector = New Connector(17419).Start()
@@ -179,7 +179,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C9: Ctrl+Shift+Alt+F12 shows and hides the status log; Beenden asks, then ends
+    'Ctrl+Shift+Alt+F12 shows and hides the status log; Beenden asks, then ends
     <Fact>
     Public Sub Window_ShowsStatusLogAndEndsOnRequest()
         Using c As Connector = New Connector(17422).Start()
@@ -200,7 +200,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C10: MODULE 200 ends a running Online-Viewer and starts it anew; so does the button
+    'MODULE 200 ends a running Online-Viewer and starts it anew; so does the button
     <Fact>
     Public Sub Module200_StartsTheOnlineViewer()
         Using c As Connector = New Connector(17420).Start()
@@ -215,7 +215,7 @@ Public Class ConnectorTests
         End Using
     End Sub
 
-    'C11: a newer usInterfaces.dll in the data folder's updates_v7: on yes the update client starts
+    'A newer usInterfaces.dll in the data folder's updates_v7: on yes the update client starts
     'from the local ini folder with the start arguments, and the connector ends
     <Fact>
     Public Sub Update_StartsTheUpdateClient()

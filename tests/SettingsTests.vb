@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports selnoTor.settings
 
-' The settings dialog's jobs (S1-S4 of JOBS.md), its form driven in this process under Xvfb, and
+' The settings dialog's jobs, its form driven in this process under Xvfb, and
 ' the rules of the connector's own settings and texts.
 Public Class SettingsTests
     Private ReadOnly sIniFolder As String
@@ -33,7 +33,7 @@ Public Class SettingsTests
         Return frm
     End Function
 
-    'S1: the data path and the timeout from ustrich.ini, checked; nothing changed yet
+    'The data path and the timeout from ustrich.ini, checked; nothing changed yet
     <Fact>
     Public Sub Start_ShowsTheSettings()
         Using frm As frmMain = Shown()
@@ -44,7 +44,7 @@ Public Class SettingsTests
         End Using
     End Sub
 
-    'S2: leaving the field checks for usystem.ini; a wrong folder keeps Apply disabled
+    'Leaving the field checks for usystem.ini; a wrong folder keeps Apply disabled
     <Fact>
     Public Sub DataPath_IsChecked()
         Using frm As frmMain = Shown()
@@ -63,7 +63,7 @@ Public Class SettingsTests
         End Using
     End Sub
 
-    'S3: the timeout takes digits only, two at most
+    'The timeout takes digits only, two at most
     <Fact>
     Public Sub Timeout_TakesTwoDigits()
         Using frm As frmMain = Shown()
@@ -80,7 +80,7 @@ Public Class SettingsTests
         End Using
     End Sub
 
-    'S4: Apply writes the changed values and closes; Abbrechen closes without saving
+    'Apply writes the changed values and closes; Abbrechen closes without saving
     <Fact>
     Public Sub Apply_WritesTheSettings()
         Using frm As frmMain = Shown()
@@ -102,7 +102,7 @@ Public Class SettingsTests
         Assert.Contains("ProgPath=" & Application.StartupPath, sIni)
     End Sub
 
-    'C9: the connector shows the data-folder link only while the folder of ustrich.ini can be reached
+    'The connector shows the data-folder link only while the folder of ustrich.ini can be reached
     <Fact>
     Public Sub ConnectorDataPath_OnlyWhenReachable()
         selnoTor.connector4vx.cAllgemein.ReadSettings(True)
@@ -112,7 +112,7 @@ Public Class SettingsTests
         Assert.Equal("", selnoTor.connector4vx.cAllgemein.m_DataPath)
     End Sub
 
-    'C11: the texts of the update questions come from language.xml; unknown ids and 0 give "";
+    'The texts of the update questions come from language.xml; unknown ids and 0 give "";
     '"%r " becomes a line break, %1 and %2 take the parameters, another language falls back to S001
     <Fact>
     Public Sub Language_FindsTextsAndFillsMarkers()
